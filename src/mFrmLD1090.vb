@@ -638,7 +638,7 @@ Public Class mFrmLD1090
 
             .CntHP.mcntHP_Init()
             .CntHP.mcntHP_NAME(0) = gHeaderTitle
-            .CntHP.mcntHP_NAME(1) = gstrName
+            .CntHP.mcntHP_NAME(1) = gstrIni名称
 
             .CntHP.mcntHP_NAME(2) = gstrVER
             .CntHP.mcntHP_NAME(3) = "店舗番号:"
@@ -744,6 +744,7 @@ Public Class mFrmLD1090
             ' closes too.
             .ShowDialog()
 
+            Me.Enabled = True       'Mono closes no disabled form
             Me.Close()              '画面クローズ
         End With
     End Sub
