@@ -10,7 +10,7 @@ out=tests/bin/Debug/net48
 cp "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48/* "$out"/
 rm -rf "$out/INI" "$out/CSV" "$out/PDF" "$out/spool"
 export MONO_IOMAP=all
-xvfb-run -a -s "-screen 0 1280x1024x24" mono "$out/xunit.console.exe" "$out/LD1090.Tests.dll" \
+timeout 900 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$out/xunit.console.exe" "$out/LD1090.Tests.dll" \
     -parallel none -noshadow -xml "$out/results.xml"
 rc=$?
 passed=$(grep -o 'passed="[0-9]*"' "$out/results.xml" 2>/dev/null | head -1 | tr -dc 0-9)
