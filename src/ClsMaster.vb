@@ -72,23 +72,18 @@ Public Class Clsシステム
     End Function
 End Class
 
-''' <summary>店舗マスター</summary>
-Public Class Cls店舗
+''' <summary>名称マスター（店舗マスター・会員マスター）: コードの名称を返す。無ければ空文字。</summary>
+Public Class Cls名称Master
     Inherits ClsMaster
 
-    Public Function fnc名称_get(ByVal intTenpo As Integer) As String
-        Dim dRow As DataRow = fncRow_get("SELECT name FROM tenpo WHERE tenpo = :P0", intTenpo)
-        If dRow Is Nothing Then Return ""
-        Return CStr(dRow("name"))
-    End Function
-End Class
+    ReadOnly mstrSQL As String
 
-''' <summary>会員マスター</summary>
-Public Class Cls顧客
-    Inherits ClsMaster
+    Public Sub New(ByVal strTable As String, ByVal strKey As String)
+        mstrSQL = "SELECT name FROM " & strTable & " WHERE " & strKey & " = :P0"
+    End Sub
 
-    Public Function fnc名称_get(ByVal lngKyaku As Long) As String
-        Dim dRow As DataRow = fncRow_get("SELECT name FROM kmf WHERE kyaku = :P0", lngKyaku)
+    Public Function fnc名称_get(ByVal objCode As Object) As String
+        Dim dRow As DataRow = fncRow_get(mstrSQL, objCode)
         If dRow Is Nothing Then Return ""
         Return CStr(dRow("name"))
     End Function

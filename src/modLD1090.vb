@@ -7,8 +7,8 @@ Imports System.Data.OracleClient
 Public Module modLD1090
 
     Public gobjCommDB As New ClsCommDB                      '共通クラス
-    Public gobjTenpo As New Cls店舗                          '店舗マスター
-    Public gobjKmf As New Cls顧客                            '会員マスター
+    Public gobjTenpo As New Cls名称Master("tenpo", "tenpo") '店舗マスター
+    Public gobjKmf As New Cls名称Master("kmf", "kyaku")     '会員マスター
     Public gobjSname As New Clsその他名                      'その他名称
     Public gobjSystm As New Clsシステム                      'システムテーブル
     Public gobjDbnri As New ClsMaster

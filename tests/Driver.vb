@@ -32,8 +32,8 @@ Public Module Driver
     ''' </summary>
     Public Sub RunProgram(ByVal steps As Action(Of Frmプリント範囲.mFrmプリント範囲))
         gobjCommDB = New ClsCommDB
-        gobjTenpo = New Cls店舗
-        gobjKmf = New Cls顧客
+        gobjTenpo = New Cls名称Master("tenpo", "tenpo")
+        gobjKmf = New Cls名称Master("kmf", "kyaku")
         gobjSname = New Clsその他名
         gobjSystm = New Clsシステム
         gobjDbnri = New ClsMaster : gobjBunri = New ClsMaster : gobjBumon = New ClsMaster
