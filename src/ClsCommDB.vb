@@ -80,14 +80,14 @@ Public Class ClsCommDB
                     .Xml端末 = 1
                     .Xml端末名称 = "端末1"
                     .Xmlオラクル = "Data Source=127.0.0.1:15432/ld1090;User Id=ld1090;Password=ld1090"
-                    .XmlCSV_READ_PATH = mstrPATH & "\CSV"
+                    .XmlCSV_READ_PATH = System.IO.Path.Combine(mstrPATH, "CSV")
                     .XmlCSV_READ_PATHLast = .XmlCSV_READ_PATH
-                    .XmlCSV_WRITE_PATH = mstrPATH & "\CSV"
+                    .XmlCSV_WRITE_PATH = System.IO.Path.Combine(mstrPATH, "CSV")
                     .XmlCSV_WRITE_PATHLast = .XmlCSV_WRITE_PATH
                     .XmlCSV_WRITE_Last = 1
-                    .XmlEXCEL_PATH = mstrPATH & "\EXCEL"
-                    .XmlPDF_PATH = mstrPATH & "\PDF"
-                    .XmlLOG_PATH = mstrPATH & "\LOG"
+                    .XmlEXCEL_PATH = System.IO.Path.Combine(mstrPATH, "EXCEL")
+                    .XmlPDF_PATH = System.IO.Path.Combine(mstrPATH, "PDF")
+                    .XmlLOG_PATH = System.IO.Path.Combine(mstrPATH, "LOG")
                     .XmlLOG = ""
                     .Xml実行チェック = True
                     .XmlPrintNo = 1
