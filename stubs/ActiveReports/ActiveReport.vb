@@ -1,9 +1,6 @@
 ' Stands in for the ActiveReports report engine (no product code recalled; written from the callers).
 ' The report: layout from an embedded .rpx, fields, data events and Run, which lays the sections
 ' out as lines of text on fixed-size pages.
-Imports System.Collections.Generic
-Imports System.IO
-Imports System.Xml
 
 Namespace DataDynamics.ActiveReports
 

@@ -1,10 +1,6 @@
 ' Stands in for the ActiveReports report engine (no product code recalled; written from the callers).
 ' The finished document (pages as text), its "printer" (a spool file), its "PDF" export (a text
 ' file) and the viewer (a read-only multiline TextBox).
-Imports System.Collections.Generic
-Imports System.Drawing
-Imports System.IO
-Imports System.Windows.Forms
 
 Namespace DataDynamics.ActiveReports.Document
 

@@ -1,8 +1,6 @@
 ' Stands in for the ActiveReports report engine (no product code recalled; written from the callers).
 ' Sections and their controls. A section renders as lines of fixed-width text: each control sits on
 ' its Row at column X, padded to Width (full-width characters count 2).
-Imports System.Collections.Generic
-Imports System.Drawing
 
 Namespace DataDynamics.ActiveReports
 
