@@ -46,7 +46,6 @@ Public Module Driver
         mcnnMate = New System.Data.OracleClient.OracleConnection
         gdtbMain = New DataTable
         gdtbKyaku = New DataTable
-        gstrIniCSV_WRITE_PATHLast = Nothing
 
         Dim frm As Frmプリント範囲.mFrmプリント範囲 = gFrmプリント範囲
         Dim err As Exception = Nothing

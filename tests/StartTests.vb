@@ -10,7 +10,7 @@ Public Class StartTests
                        Assert.Equal(Format(Now.AddDays(-30), "yyyy/MM/dd"), frm.txt日付From.Text)
                        Assert.Equal(Format(Now, "yyyy/MM/dd"), frm.txt日付To.Text)
                        Assert.Equal({"ポイント履歴", "本部", "店舗番号:", "1", "端末番号:", "1", "担当者:", "00000"},
-                                    frm.CntHP.mcntHP_NAME.Skip(0).Take(9).Where(Function(s, i) i <> 2))
+                                    frm.CntHP.mcntHP_NAME.Take(9).Where(Function(s, i) i <> 2))
                        Assert.Equal({"終了", "表示", "即印字", "ＰＤＦ", "ＣＳＶ", "担当者", "設定"},
                                     {1, 5, 6, 7, 8, 13, 17}.Select(Function(n) frm.CntFP.mcntFPstrB_NAME(n)))
                        Assert.True(frm.chk1_1.Checked And frm.chk1_2.Checked And frm.rbn1_1.Checked)
