@@ -109,6 +109,14 @@ Namespace Frmプリント範囲
             Me.SelectNextControl(CntHP, True, True, False, True)
         End Sub
 
+        ''' <summary>
+        ''' Forms and message boxes shown over this one keep it as their owner. Under Mono their
+        ''' finalizers run at the end of the process, maybe after the fonts', and lay this form out.
+        ''' </summary>
+        Private Sub mFrmプリント範囲_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+            Me.SuspendLayout()
+        End Sub
+
         ''' <summary>項目の表示（Flag=1）と To の表示（ToTxtFlag=1）</summary>
         Private Sub subTxt_Visible()
             For Each intI As Integer In mint項目
