@@ -34,7 +34,7 @@ Public Class FrmLD1090_設定
     End Sub
 
     Private Sub FrmLD1090_設定_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
-        mstrFile = gstrAPL_PATH & "\INI\LD1090_ポイント履歴.xml"
+        mstrFile = gstrAPL_PATH & gFrmプリント範囲.mstr画面定義_File
         Try
             Using sr As New System.IO.StreamReader(mstrFile, Shift_JIS)
                 mXml画面定義 = CType(serializer.Deserialize(sr), mFrmLD1090.XmlData)

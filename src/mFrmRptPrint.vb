@@ -21,7 +21,7 @@ Public Class mFrmRptPrint
     End Sub
 
     Private Sub mFrmRptPrint_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
-        Me.Text = gstrPGMID & Replace(Replace(gHeaderTitle, "　", ""), " ", "")
+        Me.Text = gFrmプリント範囲.Text
         Me.Refresh()
         Dim rpt As New RptLD1090_Out
         rpt.Run()

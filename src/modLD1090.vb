@@ -30,7 +30,6 @@ Public Module modLD1090
     Public gstrPGMID As String = "LD1090"
     Public gstrVER As String
     Public gstrAPL_PATH As String
-    Public gstrName As String
     Public gHeaderTitle As String
     Public gstrPrinterNm As String
     Public gintPrintType As Integer
