@@ -214,7 +214,10 @@ Public Class RptLD1090_Out
         Me.Fields("TNAME").Value = CType(objRow.Item("TNAME"), String)
 
         ' The transaction type decides which DATA columns fill D1 to D7. Type 7, and any type not
-        ' listed, assigns no D field in this fetch.
+        ' listed, assigns no D field in this fetch, so they start blank for each row.
+        For Each strD As String In New String() {"D1", "D2", "D3", "D4", "D5", "D6", "D7"}
+            Me.Fields(strD).Value = ""
+        Next
         Select Case CType(objRow.Item("TYPE"), Integer)
 
             ' This case matches type 1, 6 or 9. Only D1 to D4 are filled, and D5 to D7 print
@@ -341,10 +344,10 @@ Public Class RptLD1090_Out
         key(0) = CType(Me.lblKyakuCD.Text, Long)
         Dim objRow As DataRow = gdtbKyaku.Rows.Find(key)
 
-        ' If the customer code is not found, the name and point labels keep whatever text they
-        ' already had.
+        ' If the customer code is not found, the name and point labels are left blank.
         If objRow Is Nothing Then
-            '何もしない
+            Me.lblKyakuNm.Text = ""
+            Me.lblPoint.Text = ""
         Else
             Me.lblKyakuNm.Text = CType(objRow.Item("NAME"), String)
             Me.lblPoint.Text = Format(CType(objRow.Item("POINT"), Integer), "#,##0")

@@ -2,12 +2,11 @@
 <Collection("program")>
 Public Class ReportTests
 
-    <Fact>
-    Public Sub F5_ShowsThePointHistoryPerCustomer()
-        Sample.Load()
+    ''' <summary>Runs F5 over the given stores and customers; returns the preview's text.</summary>
+    Private Function Preview(ByVal stores As String, ByVal customers As String) As String
         Dim strText As String = Nothing
         RunProgram(Sub(frm)
-                       Range(frm, "1-2", Dates, "1000-1999")
+                       Range(frm, stores, Dates, customers)
                        Answer(Sub(f)
                                   strText = AllControls(f).OfType(Of TextBox).Single().Text
                                   f.Close()
@@ -15,12 +14,29 @@ Public Class ReportTests
                        Press(frm, Keys.F5)
                        Press(frm, Keys.F1)
                    End Sub)
+        Return strText
+    End Function
+
+    <Fact>
+    Public Sub F5_ShowsThePointHistoryPerCustomer()
+        Sample.Load()
+        Dim strText As String = Preview("1-2", "1000-1999")
         Dim lines() As String = strText.Split({vbCrLf}, StringSplitOptions.None).Select(Function(l) String.Join(" ", l.Split({" "c}, StringSplitOptions.RemoveEmptyEntries))).ToArray()
         Assert.Contains("顧客コード 1001 山田太郎 ポイント 85 期間 2026/12/01 ～ 2026/12/31", lines)
         Assert.Contains("1 2026/12/01 本店 1,500 現金他 100 15 0 115", lines)
         Assert.Contains("2 2026/12/05 駅前店 2,000 現金 115 20 50 85", lines)
         Assert.Contains("顧客コード 1002 佐藤花子 ポイント 3 期間 2026/12/01 ～ 2026/12/31", lines)
         Assert.Contains("1 2026/12/03 本店 300 現金 0 3 0 3", lines)
+    End Sub
+
+    <Fact>
+    Public Sub F5_ARowOfAnUnlistedTypePrintsNoPointsOfTheRowBefore()
+        ' slip 42 has no sales and earns points with nothing held: its type is none of those listed
+        History("INSERT INTO kmf VALUES (3003, '型外')",
+                Row(20261210, 1, 41, 3003, 1, 1000), Row(20261210, 1, 41, 3003, 28, 100, 10, 0, 110),
+                Row(20261210, 1, 42, 3003, 28, 110, 5, 0, 115))
+        Dim strText As String = Preview("1-1", "3003-3003")
+        Assert.DoesNotContain("110", strText.Substring(strText.IndexOf(" 2 2026/12/10")))
     End Sub
 
     <Fact>
