@@ -6,13 +6,13 @@ Public Class RptLD1090_Out
     Inherits DataDynamics.ActiveReports.ActiveReport
 
     Dim mintI As Integer = 0
-    Dim i As Integer = 1
+    Dim mintLineCnt As Integer = 1
     Dim mintDataMax As Integer
     ''' <summary>
     ''' Row count is read once, when the report is constructed, so gdtbMain must already be filled
     ''' by then. Rows added later are never fetched, and the progress maximum uses this same count.
     ''' </summary>
-    Dim mintDitailMax As Integer = gdtbMain.Rows.Count()
+    Dim mintDetailMax As Integer = gdtbMain.Rows.Count()
     Public WithEvents PageHeader As DataDynamics.ActiveReports.PageHeader
     Private WithEvents GrpHKYAKU As DataDynamics.ActiveReports.GroupHeader
     Private WithEvents Detail As DataDynamics.ActiveReports.Detail
@@ -165,7 +165,7 @@ Public Class RptLD1090_Out
 
         ' Resetting the counter to 0 makes the first detail row even, so it gets the WhiteSmoke
         ' shade.
-        i = 0
+        mintLineCnt = 0
 
         Me.Fields("PGMID").Value = gstrPGMID
         Me.Fields("VER").Value = gstrVER
@@ -177,18 +177,17 @@ Public Class RptLD1090_Out
 
         ' The progress maximum equals the number of rows in gdtbMain, which is the number of rows
         ' FetchData will return.
-        gcntFP.mcntFPintPbar(0) = mintDitailMax             'プログレスバー最大カウント設定
+        gcntFP.mcntFPintPbar(0) = mintDetailMax             'プログレスバー最大カウント設定
     End Sub
 
     'レポートのデータ取得
-    Private Sub RptLD1090_Out2_FetchData(ByVal sender As Object, ByVal eArgs As DataDynamics.ActiveReports.ActiveReport.FetchEventArgs) Handles MyBase.FetchData
+    Private Sub RptLD1090_Out_FetchData(ByVal sender As Object, ByVal eArgs As DataDynamics.ActiveReports.ActiveReport.FetchEventArgs) Handles MyBase.FetchData
 
         Dim objRow As DataRow           'データロー設定用オブジェクト
-        Dim intCnt As Integer = 0
 
         ' Returning EOF ends the data. With an empty gdtbMain, the first fetch ends the report
         ' with no detail rows.
-        If mintI >= (mintDitailMax) Then
+        If mintI >= mintDetailMax Then
             eArgs.EOF = True
             Exit Sub
         End If
@@ -222,7 +221,7 @@ Public Class RptLD1090_Out
 
             ' This case matches type 1, 6 or 9. Only D1 to D4 are filled, and D5 to D7 print
             ' blank.
-            Case Is = 1, 6, 9
+            Case 1, 6, 9
                 Me.Fields("D1").Value = Format(CType(objRow.Item("DATA1"), Integer), "#,##0")
                 Me.Fields("D2").Value = Format(CType(objRow.Item("DATA2"), Integer), "#,##0")
                 Me.Fields("D3").Value = Format(CType(objRow.Item("DATA4"), Integer), "#,##0")
@@ -232,7 +231,7 @@ Public Class RptLD1090_Out
                 Me.Fields("D7").Value = ""
 
             ' For type 4, D5 is the literal "0", and D6 and D7 come from DATA8 and DATA9.
-            Case Is = 4
+            Case 4
                 Me.Fields("D1").Value = Format(CType(objRow.Item("DATA1"), Integer), "#,##0")
                 Me.Fields("D2").Value = Format(CType(objRow.Item("DATA2"), Integer), "#,##0")
                 Me.Fields("D3").Value = Format(CType(objRow.Item("DATA4"), Integer), "#,##0")
@@ -241,7 +240,7 @@ Public Class RptLD1090_Out
                 Me.Fields("D6").Value = Format(CType(objRow.Item("DATA8"), Integer), "#,##0")
                 Me.Fields("D7").Value = Format(CType(objRow.Item("DATA9"), Integer), "#,##0")
 
-            Case Is = 5
+            Case 5
                 Me.Fields("D1").Value = Format(CType(objRow.Item("DATA1"), Integer), "#,##0")
                 Me.Fields("D2").Value = Format(CType(objRow.Item("DATA2"), Integer), "#,##0")
                 Me.Fields("D3").Value = Format(CType(objRow.Item("DATA4"), Integer), "#,##0")
@@ -252,11 +251,11 @@ Public Class RptLD1090_Out
                 Me.Fields("D6").Value = Format(CType(objRow.Item("DATA8"), Integer), "#,##0")
                 Me.Fields("D7").Value = "0"
 
-            Case Is = 7
+            Case 7
 
             ' Type 8 uses the same layout as type 4, except that D7 is always "0" and DATA9 is not
             ' read.
-            Case Is = 8
+            Case 8
                 Me.Fields("D1").Value = Format(CType(objRow.Item("DATA1"), Integer), "#,##0")
                 Me.Fields("D2").Value = Format(CType(objRow.Item("DATA2"), Integer), "#,##0")
                 Me.Fields("D3").Value = Format(CType(objRow.Item("DATA4"), Integer), "#,##0")
@@ -265,7 +264,7 @@ Public Class RptLD1090_Out
                 Me.Fields("D6").Value = Format(CType(objRow.Item("DATA8"), Integer), "#,##0")
                 Me.Fields("D7").Value = "0"
 
-            Case Is = 10
+            Case 10
                 Me.Fields("D1").Value = Format(CType(objRow.Item("DATA1"), Integer), "#,##0")
                 ' Type 10 takes D2 from DATA7 instead of DATA2, and leaves D3 blank.
                 Me.Fields("D2").Value = Format(CType(objRow.Item("DATA7"), Integer), "#,##0")
@@ -275,7 +274,7 @@ Public Class RptLD1090_Out
                 Me.Fields("D6").Value = ""
                 Me.Fields("D7").Value = ""
             ' For type 61, DATA8 is shown unchanged in both D6 and D7.
-            Case Is = 61
+            Case 61
                 Me.Fields("D1").Value = Format(CType(objRow.Item("DATA1"), Integer), "#,##0")
                 Me.Fields("D2").Value = Format(CType(objRow.Item("DATA2"), Integer), "#,##0")
                 Me.Fields("D3").Value = Format(CType(objRow.Item("DATA4"), Integer), "#,##0")
@@ -285,7 +284,7 @@ Public Class RptLD1090_Out
                 Me.Fields("D7").Value = Format(CType(objRow.Item("DATA8"), Integer), "#,##0")
 
             ' Type 62 negates DATA8 into D5 like type 5, but leaves D7 blank instead of "0".
-            Case Is = 62
+            Case 62
                 Me.Fields("D1").Value = Format(CType(objRow.Item("DATA1"), Integer), "#,##0")
                 Me.Fields("D2").Value = Format(CType(objRow.Item("DATA2"), Integer), "#,##0")
                 Me.Fields("D3").Value = Format(CType(objRow.Item("DATA4"), Integer), "#,##0")
@@ -310,18 +309,15 @@ Public Class RptLD1090_Out
     Private Sub Detail_Format(ByVal sender As Object, ByVal e As System.EventArgs) Handles Detail.Format
         ' Rows alternate WhiteSmoke, White, WhiteSmoke, and so on. The counter runs across the
         ' whole report and does not restart for each customer.
-        If i Mod 2 = 0 Then
+        If mintLineCnt Mod 2 = 0 Then
             Detail.BackColor = Color.WhiteSmoke
         Else
             Detail.BackColor = Color.White
         End If
-        i += 1
+        mintLineCnt += 1
     End Sub
 
     Private Sub subヘッダー項目設定処理()
-
-        Dim intI As Integer = 1         'ヘッダー項目数
-
     End Sub
 
     Private Sub sub検索条件設定処理()
@@ -330,8 +326,8 @@ Public Class RptLD1090_Out
 
             ' The range labels copy the text as typed in the print range form. They are not parsed
             ' or reformatted.
-            Me.lblDateS.Text = .txt日付From.Text.ToString    '発生日付(自)
-            Me.lblDateE.Text = .txt日付To.Text.ToString    '発生日付(至)
+            Me.lblDateS.Text = .txt日付From.Text    '発生日付(自)
+            Me.lblDateE.Text = .txt日付To.Text    '発生日付(至)
 
         End With
     End Sub
