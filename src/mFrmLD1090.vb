@@ -333,16 +333,14 @@ Public Class mFrmLD1090
             .mstrHeaderNm7 = strData(7)
             .mstrHeaderNm8 = strData(8)
             .mstrHeaderNm9 = strData(9)
-            ' C_得意先, C_担当者, C_レポート, C_レジ and C_F設定 act here only as the numbers 10, 11, 14, 15 and
-            ' 17. Changing those constants would change which field is read.
-            .mstrHeaderNm10 = strData(C_得意先)
-            .mstrHeaderNm11 = strData(C_担当者)
+            .mstrHeaderNm10 = strData(10)
+            .mstrHeaderNm11 = strData(11)
             .mstrHeaderNm12 = strData(12)
             .mstrHeaderNm13 = strData(13)
-            .mstrHeaderNm14 = strData(C_レポート)
-            .mstrHeaderNm15 = strData(C_レジ)
+            .mstrHeaderNm14 = strData(14)
+            .mstrHeaderNm15 = strData(15)
             .mstrHeaderNm16 = strData(16)
-            .mstrHeaderNm17 = strData(C_F設定)
+            .mstrHeaderNm17 = strData(17)
             .mstrHeaderNm18 = strData(18)
             .mstrHeaderNm19 = strData(19)
             .mstrHeaderNm20 = strData(20)
@@ -371,14 +369,14 @@ Public Class mFrmLD1090
             .mblnchkNm1Flag = CBool(strData(7))
             .mintchkNm1_X = CInt(strData(8))
             .mintchkNm1_Y = CInt(strData(9))
-            .mstrchkNm1 = strData(C_得意先)
-            .mblnchkNm2Flag = CBool(strData(C_担当者))
+            .mstrchkNm1 = strData(10)
+            .mblnchkNm2Flag = CBool(strData(11))
             .mintchkNm2_X = CInt(strData(12))
             .mintchkNm2_Y = CInt(strData(13))
-            .mstrchkNm2 = strData(C_レポート)
-            .mblnchkNm3Flag = CBool(strData(C_レジ))
+            .mstrchkNm2 = strData(14)
+            .mblnchkNm3Flag = CBool(strData(15))
             .mintchkNm3_X = CInt(strData(16))
-            .mintchkNm3_Y = CInt(strData(C_F設定))
+            .mintchkNm3_Y = CInt(strData(17))
             .mstrchkNm3 = strData(18)
             .mblnchkNm4Flag = CBool(strData(19))
             .mintchkNm4_X = CInt(strData(20))
@@ -407,14 +405,14 @@ Public Class mFrmLD1090
             .mblnchkNm1Flag = CBool(strData(7))
             .mintchkNm1_X = CInt(strData(8))
             .mintchkNm1_Y = CInt(strData(9))
-            .mstrchkNm1 = strData(C_得意先)
-            .mblnchkNm2Flag = CBool(strData(C_担当者))
+            .mstrchkNm1 = strData(10)
+            .mblnchkNm2Flag = CBool(strData(11))
             .mintchkNm2_X = CInt(strData(12))
             .mintchkNm2_Y = CInt(strData(13))
-            .mstrchkNm2 = strData(C_レポート)
-            .mblnchkNm3Flag = CBool(strData(C_レジ))
+            .mstrchkNm2 = strData(14)
+            .mblnchkNm3Flag = CBool(strData(15))
             .mintchkNm3_X = CInt(strData(16))
-            .mintchkNm3_Y = CInt(strData(C_F設定))
+            .mintchkNm3_Y = CInt(strData(17))
             .mstrchkNm3 = strData(18)
             .mblnchkNm4Flag = CBool(strData(19))
             .mintchkNm4_X = CInt(strData(20))
@@ -447,14 +445,14 @@ Public Class mFrmLD1090
             ' Fields 1 to 18 follow the column order in the "Xml名称" line: Name, Flag, Key, PosX,
             ' PosY, Inde, Tabs, Home, Order, Note, NoteContents, ToTxtFlag, InitFrom, InitTo,
             ' NnsMaxByte, CopyFlag, Memo1, Meno2.
-            .mintNoteFlag = CInt(strData(C_得意先))
-            .mstrNoteContents = strData(C_担当者)
+            .mintNoteFlag = CInt(strData(10))
+            .mstrNoteContents = strData(11)
             .mintToTxtFlag = CInt(strData(12))
             .mlngInitFrom = CLng(strData(13))
-            .mlngInitTo = CLng(strData(C_レポート))
-            .mintNnsMaxByte = CInt(strData(C_レジ))
+            .mlngInitTo = CLng(strData(14))
+            .mintNnsMaxByte = CInt(strData(15))
             .mintCopyFlag = CInt(strData(16))
-            .mstrMemo1 = strData(C_F設定)
+            .mstrMemo1 = strData(17)
             .mstrMemo2 = strData(18)
         End With
 
@@ -651,7 +649,7 @@ Public Class mFrmLD1090
             .CntHP.mcntHP_NAME(8) = Format(glngIni担当者, "####0")
             If Len(mXml画面定義.Xmlプリンター.Trim) > 0 Then
                 ' Slot 11 shows the printer name from the definition when one is set.
-                .CntHP.mcntHP_NAME(C_担当者) = mXml画面定義.Xmlプリンター
+                .CntHP.mcntHP_NAME(11) = mXml画面定義.Xmlプリンター
             End If
             .CntHP.mcntHP_Disp()
 
@@ -659,48 +657,48 @@ Public Class mFrmLD1090
 
             .CntFP.mcntFP_Init()
             .CntFP.mcntFPintF_FUNC(0) = True
-            .CntFP.mcntFPintF_FUNC(1) = True
-            .CntFP.mcntFPstrL_NAME(1) = "F1"
-            .CntFP.mcntFPstrB_NAME(1) = "終了"
-            .CntFP.mcntFPcolBColor(1) = Color.LightCoral
-            .CntFP.mcntFPcolFColor(1) = Color.Black
+            .CntFP.mcntFPintF_FUNC(C_F終了) = True
+            .CntFP.mcntFPstrL_NAME(C_F終了) = "F1"
+            .CntFP.mcntFPstrB_NAME(C_F終了) = "終了"
+            .CntFP.mcntFPcolBColor(C_F終了) = Color.LightCoral
+            .CntFP.mcntFPcolFColor(C_F終了) = Color.Black
 
-            .CntFP.mcntFPintF_FUNC(3) = False
-            .CntFP.mcntFPstrL_NAME(3) = "F3"
-            .CntFP.mcntFPstrB_NAME(3) = "中止"
-            .CntFP.mcntFPcolBColor(3) = Color.LightPink
-            .CntFP.mcntFPcolFColor(3) = Color.Red
+            .CntFP.mcntFPintF_FUNC(C_F中止) = False
+            .CntFP.mcntFPstrL_NAME(C_F中止) = "F3"
+            .CntFP.mcntFPstrB_NAME(C_F中止) = "中止"
+            .CntFP.mcntFPcolBColor(C_F中止) = Color.LightPink
+            .CntFP.mcntFPcolFColor(C_F中止) = Color.Red
 
-            .CntFP.mcntFPintF_FUNC(5) = True
-            .CntFP.mcntFPstrL_NAME(5) = "F5"
-            .CntFP.mcntFPstrB_NAME(5) = "表示"
-            .CntFP.mcntFPcolBColor(5) = gcolB表示
-            .CntFP.mcntFPcolFColor(5) = gcolF表示
+            .CntFP.mcntFPintF_FUNC(C_F印刷) = True
+            .CntFP.mcntFPstrL_NAME(C_F印刷) = "F5"
+            .CntFP.mcntFPstrB_NAME(C_F印刷) = "表示"
+            .CntFP.mcntFPcolBColor(C_F印刷) = gcolB表示
+            .CntFP.mcntFPcolFColor(C_F印刷) = gcolF表示
 
-            .CntFP.mcntFPintF_FUNC(6) = True
-            .CntFP.mcntFPstrL_NAME(6) = "F6"
-            .CntFP.mcntFPstrB_NAME(6) = "即印字"
-            .CntFP.mcntFPcolBColor(6) = gcolB即印字
-            .CntFP.mcntFPcolFColor(6) = gcolF即印字
+            .CntFP.mcntFPintF_FUNC(C_F即印刷) = True
+            .CntFP.mcntFPstrL_NAME(C_F即印刷) = "F6"
+            .CntFP.mcntFPstrB_NAME(C_F即印刷) = "即印字"
+            .CntFP.mcntFPcolBColor(C_F即印刷) = gcolB即印字
+            .CntFP.mcntFPcolFColor(C_F即印刷) = gcolF即印字
 
 
-            .CntFP.mcntFPintF_FUNC(7) = True
-            .CntFP.mcntFPstrL_NAME(7) = "F7"
-            .CntFP.mcntFPstrB_NAME(7) = "ＰＤＦ"
-            .CntFP.mcntFPcolBColor(7) = gcolBＰＤＦ
-            .CntFP.mcntFPcolFColor(7) = gcolFＰＤＦ
+            .CntFP.mcntFPintF_FUNC(C_FＰＤＦ) = True
+            .CntFP.mcntFPstrL_NAME(C_FＰＤＦ) = "F7"
+            .CntFP.mcntFPstrB_NAME(C_FＰＤＦ) = "ＰＤＦ"
+            .CntFP.mcntFPcolBColor(C_FＰＤＦ) = gcolBＰＤＦ
+            .CntFP.mcntFPcolFColor(C_FＰＤＦ) = gcolFＰＤＦ
 
-            .CntFP.mcntFPintF_FUNC(8) = True
-            .CntFP.mcntFPstrL_NAME(8) = "F8"
-            .CntFP.mcntFPstrB_NAME(8) = "ＣＳＶ"
-            .CntFP.mcntFPcolBColor(8) = gcolBＣＳＶ
-            .CntFP.mcntFPcolFColor(8) = gcolFＣＳＶ
+            .CntFP.mcntFPintF_FUNC(C_FＣＳＶ) = True
+            .CntFP.mcntFPstrL_NAME(C_FＣＳＶ) = "F8"
+            .CntFP.mcntFPstrB_NAME(C_FＣＳＶ) = "ＣＳＶ"
+            .CntFP.mcntFPcolBColor(C_FＣＳＶ) = gcolBＣＳＶ
+            .CntFP.mcntFPcolFColor(C_FＣＳＶ) = gcolFＣＳＶ
 
-            .CntFP.mcntFPintF_FUNC(13) = False
-            .CntFP.mcntFPstrL_NAME(13) = "F1 "
-            .CntFP.mcntFPstrB_NAME(13) = "担当者"
-            .CntFP.mcntFPcolBColor(13) = Color.LightGray
-            .CntFP.mcntFPcolFColor(13) = Color.Black
+            .CntFP.mcntFPintF_FUNC(C_F担当) = False
+            .CntFP.mcntFPstrL_NAME(C_F担当) = "F1 "
+            .CntFP.mcntFPstrB_NAME(C_F担当) = "担当者"
+            .CntFP.mcntFPcolBColor(C_F担当) = Color.LightGray
+            .CntFP.mcntFPcolFColor(C_F担当) = Color.Black
 
             .CntFP.mcntFPintF_FUNC(C_F設定) = False
             .CntFP.mcntFPstrL_NAME(C_F設定) = "F5 "
@@ -713,7 +711,7 @@ Public Class mFrmLD1090
             For intC As Integer = 1 To 24
                 .Fkey(intC) = .CntFP.mcntFPintF_FUNC(intC)
             Next
-            .CntFP.cntsubFP_Disp(C_F終了)
+            .CntFP.cntsubFP_Disp(1)
 
             .mblnChk_Cancel = False
             .CntHP.mcntHP_NAME(8) = Format(glngIni担当者, "00000")
@@ -1549,7 +1547,7 @@ Public Class mFrmLD1090
                     Dim Frm厨 As New FrmLD1090_設定
                     Frm厨.ShowDialog()
                     Frm厨 = Nothing
-                    .CntFP.cntsubFP_Disp(C_F終了)
+                    .CntFP.cntsubFP_Disp(1)
                 Case C_F終了
                     '----------------------------------------------------------------------------
                     '　Ｃａｓｅ Ｃ_F終了
@@ -1673,7 +1671,7 @@ Public Class mFrmLD1090
         With gFrmプリント範囲
             If .mblnERR_On = True Then
                 With gobjCommDB
-                    If .FncGET_MSG(C_F設定, C_F設定) Then
+                    If .FncGET_MSG(17, 17) Then
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
                 End With
@@ -1687,7 +1685,7 @@ Public Class mFrmLD1090
             If .chk1_1.Checked = False And _
                .chk1_2.Checked = False Then
                 With gobjCommDB
-                    If .FncGET_MSG(C_F設定, C_F設定) Then
+                    If .FncGET_MSG(17, 17) Then
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
                 End With
