@@ -306,15 +306,15 @@ Public Class mFrmLD1090
         For intI = 0 To strData.GetUpperBound(0)
             Select Case intI
                 Case 0
-                    gudtCommandData(1).mstrConnand = strData(0)       'プロセスID
+                    gudtCommandData(1).mstrCommand = strData(0)       'プロセスID
                 Case 1
-                    gudtCommandData(2).mstrConnand = strData(1)          ' 担当者
+                    gudtCommandData(2).mstrCommand = strData(1)          ' 担当者
                 Case 2
-                    gudtCommandData(3).mstrConnand = strData(2)          '得意先
+                    gudtCommandData(3).mstrCommand = strData(2)          '得意先
                 Case 3
-                    gudtCommandData(4).mstrConnand = strData(3)          '機能№
+                    gudtCommandData(4).mstrCommand = strData(3)          '機能№
                 Case 4                                                   '
-                    gudtCommandData(5).mstrConnand = strData(4)             '
+                    gudtCommandData(5).mstrCommand = strData(4)             '
             End Select
         Next
     End Sub
@@ -747,22 +747,21 @@ Public Class mFrmLD1090
         End With
     End Sub
     Private Sub subCommand_処理()
-        Dim Frm厨房請求書 As Frmプリント範囲.mFrmプリント範囲 = gFrmプリント範囲
-        With Frm厨房請求書
+        With gFrmプリント範囲
             ' Only applies when the second radio group's flag is 1; the default definition string
             ' sets it to 0. Values 1 to 5 pick that option, and anything else picks the sixth.
             If .gudtラジオボックス項目Data(C_ラジオ2).mintFlag = 1 Then
                 ' For a String, an empty value also compares equal to Nothing here. With no
                 ' command line the sixth option, 期間指定, is chosen.
-                If gudtCommandData(1).mstrConnand = Nothing Then
+                If gudtCommandData(1).mstrCommand = Nothing Then
                     .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm6_Chk = True
                 Else
-                    If IsNumeric(gudtCommandData(1).mstrConnand) = False Then
+                    If IsNumeric(gudtCommandData(1).mstrCommand) = False Then
                         .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm6_Chk = True
-                    ElseIf CInt(gudtCommandData(1).mstrConnand) = 0 Then
+                    ElseIf CInt(gudtCommandData(1).mstrCommand) = 0 Then
                         .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm6_Chk = True
                     Else
-                        Select Case CInt(gudtCommandData(1).mstrConnand)
+                        Select Case CInt(gudtCommandData(1).mstrCommand)
                             Case 1
                                 .gudtラジオボックス項目Data(C_ラジオ2).mblnchkNm1_Chk = True
                             Case 2
@@ -1530,7 +1529,7 @@ Public Class mFrmLD1090
     Private Sub gFrmプリント範囲_Out(ByVal e As Integer)
         ''ボタンイベント定義
         Dim frmPrint As New mFrmRptPrint
-        Dim fncDataAOut_Sakusei As Integer
+        Dim intPDFStatus As Integer
         '
         With gFrmプリント範囲
             .CntFP.mcntFPintPbar(1) = 0
@@ -1544,9 +1543,9 @@ Public Class mFrmLD1090
             gintRbnFlag4 = 0
             Select Case e
                 Case C_F設定
-                    Dim Frm厨 As New FrmLD1090_設定
-                    Frm厨.ShowDialog()
-                    Frm厨 = Nothing
+                    Dim frm設定 As New FrmLD1090_設定
+                    frm設定.ShowDialog()
+                    frm設定 = Nothing
                     .CntFP.cntsubFP_Disp(1)
                 Case C_F終了
                     '----------------------------------------------------------------------------
@@ -1627,10 +1626,10 @@ Public Class mFrmLD1090
                                 End If
                             End With
                             gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
-                            fncDataAOut_Sakusei = subPDFFile_Out()
+                            intPDFStatus = subPDFFile_Out()
                             ' The PDF is produced only when a file was chosen, that is when the
                             ' status is 0.
-                            If fncDataAOut_Sakusei = 0 Then
+                            If intPDFStatus = 0 Then
                                 gintPrintType = 3
                                 frmPrint.ShowDialog()
                                 frmPrint = Nothing

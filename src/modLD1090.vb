@@ -128,7 +128,7 @@ Public Module modLD1090
     End Structure
 
     Structure CommandData
-        Dim mstrConnand As String
+        Dim mstrCommand As String
     End Structure
 
     'チェックボックス・ラジオボタンのグループ定義
