@@ -1,4 +1,4 @@
--- LD1090 ポイント履歴: the tables the program reads, with the entries its jobs need.
+-- LD1090 ポイント履歴: the tables the program reads, with the fixed entries it needs.
 -- Plain SQL that Oracle and the PostgreSQL stand-in (stubs/db.sh) both take.
 
 -- その他名称 (name table): main 999 / sub 148 = default date range in days,

@@ -1,4 +1,4 @@
-''' <summary>F8, the CSV file (issue 3), and the rules the slip lines rest on.</summary>
+''' <summary>F8, the CSV file, and the rules the slip lines rest on.</summary>
 <Collection("program")>
 Public Class CsvTests
 

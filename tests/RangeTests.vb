@@ -1,4 +1,4 @@
-''' <summary>The print-range form (issue 4) and the aggregation it drives (issue 5).</summary>
+''' <summary>The print-range form and the aggregation it drives.</summary>
 <Collection("program")>
 Public Class RangeTests
 

@@ -1,4 +1,4 @@
-''' <summary>The report (issue 6): F5 preview, F6 print, F7 PDF; and its printer (issue 7).</summary>
+''' <summary>The report: F5 preview, F6 print, F7 PDF; and its printer.</summary>
 <Collection("program")>
 Public Class ReportTests
 

@@ -1,4 +1,4 @@
-''' <summary>The program's start (issue 2) and its end with F1.</summary>
+''' <summary>The program's start and its end with F1.</summary>
 <Collection("program")>
 Public Class StartTests
 
